@@ -371,7 +371,7 @@ Public Class TORTERIOString
                         If ANZ < 0 Then
                             ' The length being compared includes a leading minus sign, so "-12"
                             ' counts as three positions.
-                            If tmpVorkommaAttValue.Length > ANZ Then
+                            If tmpVorkommaAttValue.Length > -ANZ Then
                                 Select Case RetErrLanguage
                                     Case 1
                                         RetErrStr = "Unzulässige Anzahl Vorkommastellen" & getErrStr(AttValue, SyntaxStr, AttTagString)
@@ -517,7 +517,7 @@ Public Class TORTERIOString
                     If Not VorkommaStelle = "X" Then
                         Dim ANZ As Integer = Val(VorkommaStelle)
                         If ANZ < 0 Then
-                            If tmpVorkommaAttValue.Length > ANZ Then
+                            If tmpVorkommaAttValue.Length > -ANZ Then
                                 Select Case RetErrLanguage
                                     Case 1
                                         RetErrStr = "Unzulässige Anzahl Vorkommastellen" & getErrStr(AttValue, SyntaxStr, AttTagString)
@@ -548,7 +548,7 @@ Public Class TORTERIOString
                     If Not NachkommaStelle = "X" Then
                         Dim ANZ As Integer = Val(NachkommaStelle)
                         If ANZ < 0 Then
-                            If tmpNachKommaAttValue.Length > ANZ Then
+                            If tmpNachKommaAttValue.Length > -ANZ Then
                                 Select Case RetErrLanguage
                                     Case 1
                                         RetErrStr = "Unzulässige Anzahl Nachkommastellen" & getErrStr(AttValue, SyntaxStr, AttTagString)

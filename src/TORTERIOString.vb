@@ -13,7 +13,6 @@ Public Class TORTERIOString
     Public Shared Function TORTERIO_StringPart(ByVal Str As String, ByVal Part As Integer, ByVal SplitChar As String) As String
         Dim localString As String = ""
         Try
-            localString = ""
             ' An empty input or separator returns "". An index outside the parts also returns "",
             ' as does any exception, including one from a Nothing argument.
             If Str.Length > 0 AndAlso SplitChar.Length > 0 Then

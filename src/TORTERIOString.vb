@@ -454,11 +454,11 @@ Public Class TORTERIOString
                 ' separator character. For "12,5x" the separator sits at position 3, digits are
                 ' read from position 4, so "5" is collected and the scan stops at "x".
                 For i As Integer = tmpVorkommaAttValue.Length + 1 To RestValue.Length
-                    Dim AZ As String = Mid(RestValue, i + 1, 1)
-                    If Not tmpValidChars.IndexOf(AZ) >= 0 Then
+                    Dim Akchar As String = Mid(RestValue, i + 1, 1)
+                    If Not tmpValidChars.IndexOf(Akchar) >= 0 Then
                         Exit For
                     Else
-                        tmpNachKommaAttValue &= AZ
+                        tmpNachKommaAttValue &= Akchar
                     End If
                 Next
                 If RetErrStr.Length = 0 Then
